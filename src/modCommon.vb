@@ -4,6 +4,7 @@ Public Module modCommon
     Public g_TList As List(Of TitleID)
     Public g_SelectedProfile As XElement
     Public g_CalnorelAvailable As Boolean  ' True we we can ignore certain rules etc.
+    Public g_JolieAvailable As Boolean
 
     Public Enum eCheckStatus
         Unverified
@@ -20,6 +21,7 @@ Public Module modCommon
     ''' Returns an empty string for a missing element, so optional profile nodes can be read without
     ''' a null check. Any failure is shown and also yields an empty string.
     ''' </summary>
+    <Extension()>
     Public Function ValueOrEmpty(element As XElement) As String
         Try
             If element Is Nothing Then

@@ -34,11 +34,11 @@ Public Class ucDiscs
             ' error.
             m_Discs = g_SelectedProfile.Element("Discs")
 
-            strDiscText = String.Empty
             intCount = 0
             For Each m_Disc As XElement In m_Discs.Elements()
                 ' Discs are numbered from 1 in document order.
                 intCount += 1
+                strDiscText = String.Empty
 
                 'DISC INFO
                 'A: Avita 30 Plus SL 11P502320200A 47719A

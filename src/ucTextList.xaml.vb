@@ -180,7 +180,7 @@ Public Class ucTextList
             Dim NewStatus As eCheckStatus = eCheckStatus.Verified
             ' The first entry that is not True decides the status: Nothing gives Unverified and
             ' False gives Corrected. An empty list stays Verified.
-            For Each PV In m_ItemsList
+            For Each PV As PromptValue In m_ItemsList
                 If Not PV.Checked.HasValue Then
                     NewStatus = eCheckStatus.Unverified
                     Exit For
@@ -236,7 +236,7 @@ Public Class ucTextList
                 End If
             End If
 
-            For Each PV In m_ItemsList
+            For Each PV As PromptValue In m_ItemsList
                 AddGridItem(PV.Prompt, PV.Value, PV.Checked, PV.Locked)
             Next
 
