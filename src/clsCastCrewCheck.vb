@@ -13,18 +13,19 @@ Public Class clsCastCrewCheck
     End Function
 
     Public Shared Sub ExportCast(Actors As XElement, Title As String)
-        Try
-            Dim cast As New XElement("CastInformation", New XElement("Title", Title), Actors)
-            cast.Save(Path.Combine(GetFolder(), "Cast.xml"))
-        Catch ex As Exception
-            clsError.ShowError(ex)
-        End Try
+        Export("Cast.xml", New XElement("CastInformation", New XElement("Title", Title), Actors))
     End Sub
 
     Public Shared Sub ExportCrew(Credits As XElement, Title As String)
+        Export("Crew.xml", New XElement("CrewInformation", New XElement("Title", Title), Credits))
+    End Sub
+
+    ''' <summary>
+    ''' Writes the information into the hand-over folder, replacing the earlier file.
+    ''' </summary>
+    Private Shared Sub Export(FileName As String, Information As XElement)
         Try
-            Dim crew As New XElement("CrewInformation", New XElement("Title", Title), Credits)
-            crew.Save(Path.Combine(GetFolder(), "Crew.xml"))
+            Information.Save(Path.Combine(GetFolder(), FileName))
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try
