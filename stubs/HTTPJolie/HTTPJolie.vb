@@ -1,7 +1,6 @@
 ' Stand-in for HTTPJolie, the HTTP add-on of the catalogue program, which is not available here.
 ' It answers the requests DvdpVerify sends from a catalogue export file instead of a live catalogue.
 ' Start: HTTPJolie.exe <export file> <port> [selected ID]   (on Linux: mono HTTPJolie.exe ...)
-Imports System.IO
 Imports System.Net
 Imports System.Text
 Imports System.Threading
