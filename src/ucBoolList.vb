@@ -29,6 +29,7 @@ Public Class ucBoolList
     Public Sub Clear()
 
         lstItems.Items.Clear()
+        m_Status = modCommon.eCheckStatus.Verified
 
     End Sub
 

@@ -42,6 +42,7 @@ Public Class ucOverview
 
     Public Sub Load()
         m_Status = modCommon.eCheckStatus.Unverified
+        chkOK.IsChecked = False
         dp2Main.Background = FindResource("UnverifiedBackground")
         RaiseEvent StatusChanged(Me, m_Status)
         ReLoad()
