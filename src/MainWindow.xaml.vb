@@ -257,6 +257,10 @@ Public Class MainWindow
         Try
             ' The export is streamed, and each DVD element is parsed into its own XElement rather
             ' than loading one large document.
+            ' The worker keeps the collections it was started with, so a later load that
+            ' replaces g_Dict and g_TList is not filled by this one.
+            Dim Dict As Dictionary(Of String, XElement) = g_Dict
+            Dim TList As List(Of TitleID) = g_TList
             Using xmlReader As XmlReader = XmlReader.Create(m_Filename)
                 Dim ctr As Integer = 0
                 Dim newElement As XElement
@@ -265,25 +269,27 @@ Public Class MainWindow
                 ' Throws if the root element is not Collection. The catch then ends the load with
                 ' nothing added.
                 xmlReader.ReadStartElement("Collection")
-                xmlReader.ReadToFollowing("DVD")
-                Do While xmlReader.Name Is "DVD"
+                ' ReadToFollowing moves past the current node, so it is skipped when the reader
+                ' already sits on a DVD (no whitespace before it).
+                If xmlReader.Name <> "DVD" Then xmlReader.ReadToFollowing("DVD")
+                Do While xmlReader.Name = "DVD"
                     ctr += 1
                     ' ReadFrom consumes the whole DVD element, end tag included.
                     newElement = CType(XNode.ReadFrom(xmlReader), XElement)
                     Key = newElement.Element("ID").Value
                     ' Add throws on a duplicate ID. The load stops there, keeping the titles
                     ' already read.
-                    g_Dict.Add(Key, newElement)
+                    Dict.Add(Key, newElement)
                     T = New TitleID
                     T.ID = Key
                     T.Title = newElement.Element("Title").Value
-                    g_TList.Add(T)
+                    TList.Add(T)
                     ' ReportProgress receives the running count, not a percentage. For example,
                     ' after 300 titles the menu shows "300".
                     If ctr Mod 100 = 0 Then
-                        m_bgwLoad.ReportProgress(ctr)
+                        CType(sender, BackgroundWorker).ReportProgress(ctr)
                     End If
-                    xmlReader.ReadToFollowing("DVD")
+                    If xmlReader.Name <> "DVD" Then xmlReader.ReadToFollowing("DVD")
                 Loop
             End Using
         Catch ex As Exception
