@@ -49,7 +49,7 @@ Public Class ucCastCrew
     ''' <summary>
     ''' Returns True when CastCrewCheck is running or could be started from the stored path. Returns
     ''' False when neither is possible or an error occurs. When the process is running, its path is
-    ''' stored in clsSettings.CccPath for later starts.
+    ''' stored in clsSettings.CccPath for later starts when it can be read.
     ''' </summary>
     Public Function CheckCCC() As Boolean
         Dim blnOpened As Boolean = False
@@ -59,17 +59,20 @@ Public Class ucCastCrew
             Dim cccId As Integer = GetCccId()
             If cccId <> 0 Then
                 'The CCC app is already running so get it's location
-                clsSettings.CccPath = GetProcessPath(cccId)
+                ' An empty path means the query failed; the stored path is kept then.
+                Dim strPath As String = GetProcessPath(cccId)
+                If strPath <> String.Empty Then clsSettings.CccPath = strPath
                 blnOpened = True
             ElseIf System.IO.File.Exists(clsSettings.CccPath) Then
                 'The CCC app isn't running but we know where it is so start it up
                 Process.Start(clsSettings.CccPath)
+                Dim dtmGiveUp As Date = Now.AddSeconds(10)
                 Do
-                    ' Polls every 100 ms until clsCastCrewCheck.CastCrewCheckStarted returns True;
-                    ' the calling thread waits until then.
+                    ' Polls every 100 ms until clsCastCrewCheck.CastCrewCheckStarted returns True,
+                    ' for at most 10 seconds; the calling thread waits until then.
                     Thread.Sleep(100)
-                Loop While Not clsCastCrewCheck.CastCrewCheckStarted()
-                blnOpened = True
+                    blnOpened = clsCastCrewCheck.CastCrewCheckStarted()
+                Loop Until blnOpened OrElse Now > dtmGiveUp
             Else
                 'The CCC app is not running and its previously known location doesn't physically exist
                 blnOpened = False
