@@ -229,11 +229,12 @@ Public Class ucTextList
             Dim i As Integer = 0
 
             If m_Reordered Then
-                ' Contains compares the structure's fields, so the marker is added only once.
-                If Not m_ItemsList.Contains(m_ReorderedPv) Then
+                ' The marker is found by its prompt, as a click may have changed its Checked, so
+                ' it is added only once. It does not count as an entry.
+                If Not m_ItemsList.Exists(Function(PV) PV.Prompt = cReordered) Then
                     m_ItemsList.Add(m_ReorderedPv)
-                    i = 1
                 End If
+                i = 1
             End If
 
             For Each PV As PromptValue In m_ItemsList
@@ -337,10 +338,10 @@ Public Class ucTextList
     Private Sub ResetValue(SelectedRow As Integer)
         Try
             Dim PV As PromptValue = m_ItemsList(SelectedRow)
-            ' Locked is left unchanged, and the value goes back to the one captured when the entry
-            ' was created.
+            ' Locked is left unchanged and a locked entry stays verified; the value goes back to
+            ' the one captured when the entry was created.
             PV.Value = PV.OriginalValue
-            PV.Checked = Nothing
+            If Not PV.Locked Then PV.Checked = Nothing
             m_ItemsList(SelectedRow) = PV
         Catch ex As Exception
             clsError.ShowError(ex)
@@ -368,7 +369,7 @@ Public Class ucTextList
         Try
             Dim maxcount As Integer = MaxItems
             ' The marker entry raises the limit by one, matching AddListItem.
-            If m_ItemsList.Contains(m_ReorderedPv) Then
+            If m_ItemsList.Exists(Function(PV) PV.Prompt = cReordered) Then
                 maxcount += 1
             End If
 
