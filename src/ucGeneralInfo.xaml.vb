@@ -70,7 +70,7 @@ Public Class ucGeneralInfo
             Next
 
             If lstGenres.Count = 0 Then
-                lstGenres.AddListItem("Genres", "")
+                lstGenres.AddListItem("Genre", "")
             End If
         Catch ex As Exception
             clsError.ShowError(ex)
