@@ -30,6 +30,7 @@ Public Class ucBoolList
 
         lstItems.Items.Clear()
         m_Status = modCommon.eCheckStatus.Verified
+        lstItems.ClearValue(Controls.Control.BackgroundProperty)
 
     End Sub
 
