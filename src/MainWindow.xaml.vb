@@ -194,7 +194,6 @@ Public Class MainWindow
                 EnableJolieFunction(True)
             End If
             Me.FontSize = clsSettings.StandardFontSize
-            MainMenu.FontSize = clsSettings.StandardFontSize
             MainMenu.FontSize = FontSize
             If File.Exists(clsSettings.LastUsedFile) Then
                 mnuReopen.Header = String.Format("Open {0}", Path.GetFileName(clsSettings.LastUsedFile))
@@ -430,7 +429,6 @@ Public Class MainWindow
     End Sub
 
     Private Sub mnuSettings_Click(sender As Object, e As RoutedEventArgs) Handles mnuSettings.Click
-        Dim TempUseJolie As Boolean = g_JolieAvailable
         With New winSettings
             .Owner = Me
             .ShowDialog()

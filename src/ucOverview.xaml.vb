@@ -33,8 +33,7 @@ Public Class ucOverview
             s = s.Replace("&lt;", "<").Replace("&gt;", ">").Replace(vbLf, "<br>").Replace("’", "&#8217")
             s = s.Replace("„", "&bdquo;").Replace(Chr(147), "&ldquo;").Replace("—", "&mdash;").Replace("–", "&ndash;")
             s = s.Replace("•", "&bull;").Replace("™", "&trade;").Replace("†", "&dagger;").Replace("‰", "&permil;")
-            Dim t As String = m_Para & s & "</p></body>"
-            wbOverview.NavigateToString(t)
+            wbOverview.NavigateToString(m_Para & s & "</p></body>")
         Catch ex As Exception
             clsError.ShowError(ex)
         End Try

@@ -67,7 +67,7 @@ Public Class ucSelector
                         Dim Hits As Integer = 0
                         Dim Names() As String = Name.Split(" "c)
                         For Each n In Names
-                            If System.Text.RegularExpressions.Regex.Matches(t, String.Join(" ", New String() {String.Format("\b{0}\b", System.Text.RegularExpressions.Regex.Escape(n))}), System.Text.RegularExpressions.RegexOptions.IgnoreCase).Count > 0 Then
+                            If System.Text.RegularExpressions.Regex.Matches(t, String.Format("\b{0}\b", System.Text.RegularExpressions.Regex.Escape(n)), System.Text.RegularExpressions.RegexOptions.IgnoreCase).Count > 0 Then
                                 Hits += 1
                             End If
                         Next

@@ -65,7 +65,6 @@ Public Class ucTextList
                 .RowDefinitions.Add(R)
                 Dim Cb As New CheckBox
                 Cb.Content = Prompt
-                Cb.IsChecked = Nothing
                 Cb.Margin = New Thickness(0, 0, 5, 0)
                 Cb.IsChecked = Checked
                 AddHandler Cb.Click, AddressOf Cb_Click
@@ -253,7 +252,7 @@ Public Class ucTextList
     Private Sub SetTextboxBackground(cb As CheckBox)
         Try
             Dim Row As Integer = cb.GetValue(Grid.RowProperty)
-            Dim Tb As TextBox = grdText.Children(CInt((Row * 2) + 1))
+            Dim Tb As TextBox = grdText.Children(Row * 2 + 1)
             If Not cb.IsChecked.HasValue Then
                 Tb.Background = FindResource("UnverifiedColor")
             Else
