@@ -89,8 +89,8 @@ Public Class ucCastCrew
         Dim intCccId As Integer = 0
 
         Try
-            Dim binCccProcesses() As Process = Process.GetProcesses()
-            For Each proc As Process In binCccProcesses
+            Dim arrProcesses() As Process = Process.GetProcesses()
+            For Each proc As Process In arrProcesses
                 ' If several processes match, the last one listed wins; 0 means none was found.
                 If proc.ProcessName = "CastCrewCheck" Then intCccId = proc.Id
             Next

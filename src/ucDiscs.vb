@@ -23,46 +23,46 @@ Public Class ucDiscs
     End Sub
 
     Private Sub LoadDiscs()
-        Dim m_Discs As XElement
+        Dim xeDiscs As XElement
         Dim strDiscText As String
-        Dim strZeroOne As String
+        Dim strLayers As String
         Dim intCount As Integer
 
         Try
             lstDiscs.Clear()
             ' If the profile has no Discs element, the loop below throws and the catch shows the
             ' error.
-            m_Discs = g_SelectedProfile.Element("Discs")
+            xeDiscs = g_SelectedProfile.Element("Discs")
 
             intCount = 0
-            For Each m_Disc As XElement In m_Discs.Elements()
+            For Each xeDisc As XElement In xeDiscs.Elements()
                 ' Discs are numbered from 1 in document order.
                 intCount += 1
                 strDiscText = String.Empty
 
                 'DISC INFO
                 'A: Avita 30 Plus SL 11P502320200A 47719A
-                If Not m_Disc.Element("DescriptionSideA") = String.Empty Then
-                    strZeroOne = "SL"
+                If Not xeDisc.Element("DescriptionSideA") = String.Empty Then
+                    strLayers = "SL"
                     ' Only the exact text "true" gives ML; any other value or a missing element
                     ' gives SL.
-                    If m_Disc.Element("DualLayeredSideA") = "true" Then
-                        strZeroOne = "ML"
+                    If xeDisc.Element("DualLayeredSideA") = "true" Then
+                        strLayers = "ML"
                     End If
-                    Dim strProductTitleSideA As String = m_Disc.Element("DescriptionSideA").Value
-                    Dim strDiscIDSideA As String = m_Disc.Element("DiscIDSideA").Value
+                    Dim strProductTitleSideA As String = xeDisc.Element("DescriptionSideA").Value
+                    Dim strDiscIDSideA As String = xeDisc.Element("DiscIDSideA").Value
                     ' The trailing two spaces separate side A from side B, e.g. "Disc 2: A: title
                     ' SL id  B: title ML id".
-                    strDiscText = String.Format("A: {0} {1} {2}  ", strProductTitleSideA, strZeroOne, strDiscIDSideA)
+                    strDiscText = String.Format("A: {0} {1} {2}  ", strProductTitleSideA, strLayers, strDiscIDSideA)
                 End If
-                If Not m_Disc.Element("DescriptionSideB") = String.Empty Then
-                    strZeroOne = "SL"
-                    If m_Disc.Element("DualLayeredSideB") = "true" Then
-                        strZeroOne = "ML"
+                If Not xeDisc.Element("DescriptionSideB") = String.Empty Then
+                    strLayers = "SL"
+                    If xeDisc.Element("DualLayeredSideB") = "true" Then
+                        strLayers = "ML"
                     End If
-                    Dim strProductTitleSideB As String = m_Disc.Element("DescriptionSideB").Value
-                    Dim strDiscIDSideB As String = m_Disc.Element("DiscIDSideB").Value
-                    strDiscText &= String.Format("B: {0} {1} {2}", strProductTitleSideB, strZeroOne, strDiscIDSideB)
+                    Dim strProductTitleSideB As String = xeDisc.Element("DescriptionSideB").Value
+                    Dim strDiscIDSideB As String = xeDisc.Element("DiscIDSideB").Value
+                    strDiscText &= String.Format("B: {0} {1} {2}", strProductTitleSideB, strLayers, strDiscIDSideB)
                 End If
 
                 lstDiscs.AddListItem("", String.Format("Disc {0}: {1}", intCount, strDiscText))

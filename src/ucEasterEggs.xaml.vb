@@ -16,7 +16,7 @@ Public Class ucEasterEggs
         lstEasterEggs.AddListItem("", g_SelectedProfile.Element("EasterEggs").ValueOrEmpty)
     End Sub
 
-    Private Sub lstEaterEggs_StatusChanged(Sender As Object, Status As modCommon.eCheckStatus) Handles lstEasterEggs.StatusChanged
+    Private Sub lstEasterEggs_StatusChanged(Sender As Object, Status As modCommon.eCheckStatus) Handles lstEasterEggs.StatusChanged
         ' Reports this panel as the sender and re-reads the list's current status.
         RaiseEvent StatusChanged(Me, lstEasterEggs.Status)
     End Sub
