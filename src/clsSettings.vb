@@ -38,8 +38,8 @@ Public Class clsSettings
             ' This opens the key, creating it on first run, with write access so Save can use it.
             RegKey = Registry.CurrentUser.CreateSubKey(cRegKey, True)
 
-            ' Default 1 is Contains. A stored number is cast without a range check.
-            SearchOptions = CType(CInt(RegKey.GetValue(cSearchOptions, 1)), ESearchOptions)
+            ' A stored number is cast without a range check.
+            SearchOptions = CType(CInt(RegKey.GetValue(cSearchOptions, CInt(ESearchOptions.Contains))), ESearchOptions)
             LastUsedFile = CStr(RegKey.GetValue(cLastUsedFile, String.Empty))
             StandardFontSize = CInt(RegKey.GetValue(cStandardFontSize, 12))
             CccPath = CStr(RegKey.GetValue(cCccPath, String.Empty))
